@@ -107,11 +107,11 @@ Public Class Form2
                     row.Item("節") = st2(15)
                     row.Item("伝番") = st2(1)
 
-                    If IsNumeric(row.Item("西暦年度").ToString) Then
-                        If CInt(row.Item("西暦年度").ToString) < 40 Then
-                            row.Item("西暦年度") = CInt(row.Item("西暦年度").ToString) + 1988
+                    If IsNumeric(row.Item("年度").ToString) Then
+                        If CInt(row.Item("年度").ToString) < 40 Then
+                            row.Item("西暦年度") = CInt(row.Item("年度").ToString) + 1988
                         Else
-                            row.Item("西暦年度") = CInt(row.Item("西暦年度").ToString) + 2018
+                            row.Item("西暦年度") = CInt(row.Item("年度").ToString) + 2018
 
                         End If
                     Else
@@ -250,7 +250,7 @@ Public Class Form2
         ' An existing 会計管理.csv is overwritten, not appended to.
         Using sw As StreamWriter = New StreamWriter(folderPath & "\会計管理.csv", False, System.Text.Encoding.GetEncoding("shift_jis"))
             'データの書込
-            sw.WriteLine("年度,年月日,会計名コード,摘要,支払先,収入額,予算額,支出額,収支,項,目,節,伝番,西暦年度")
+            sw.WriteLine("年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度")
 
             ' The header has 14 columns and each line writes 14 fields.
             For idx As Integer = 0 To DvCsv.Count - 1

@@ -51,6 +51,8 @@ namespace KiriToDotNetConvert.Convert
                 {
                     _objKekka.StrKekka = "失敗";
                     _objKekka.LogMsg += System.Environment.NewLine + "エラー対象データ:" + (index + 1) + "行目" + System.Environment.NewLine + "データがありません" + System.Environment.NewLine;
+                    index++;
+                    continue;
                 }
                 if (line[0].Length > 0 && line[0].Length < 2)
                 {

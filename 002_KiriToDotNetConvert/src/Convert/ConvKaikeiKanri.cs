@@ -109,7 +109,7 @@ namespace KiriToDotNetConvert.Convert
             // the log.
             int lineCnt = 0;
             //以下の場合はｺﾝﾊﾞｰﾄ処理を行わせない
-            foreach (var line in _dataList)
+            foreach (string[] line in _dataList)
             {
 
                 // The first row is the CSV header and is not checked.

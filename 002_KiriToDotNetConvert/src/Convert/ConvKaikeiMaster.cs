@@ -84,6 +84,8 @@ namespace KiriToDotNetConvert.Convert
                 {
                     _objKekka.StrKekka = "失敗";
                     _objKekka.LogMsg += System.Environment.NewLine + "エラー対象データ:" + (index + 1) + "行目" + System.Environment.NewLine + "データがありません" + System.Environment.NewLine;
+                    index++;
+                    continue;
                 }
                 kaikeiCD.Add(line[0]);
                 if (line[0].Length < 2)
