@@ -65,8 +65,9 @@ namespace KiriToDotNetConvert
             //保存されていなければ、警告を出す
             if (!tbDBPath.Modified)
             {
-                // Dispose closes the form without raising the unsaved-changes prompt.
-                Dispose();
+                // Close ends the dialog without raising the unsaved-changes prompt; under Mono, Dispose
+                // would leave the main window disabled.
+                Close();
             }
             else
             {
@@ -77,7 +78,7 @@ namespace KiriToDotNetConvert
                                                                  MessageBoxDefaultButton.Button2);
                 if (result == DialogResult.Yes)
                 {
-                    this.Dispose();
+                    this.Close();
                 }
                 return;
             }

@@ -4,6 +4,7 @@ using System.Data;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text;
 using System.Windows.Forms;
 using KiriToDotNetConvert.Ini;
 using Xunit;
@@ -73,6 +74,12 @@ namespace KiriToDotNetConvert.Tests
             return said;
         }
 
+        Form OpenDBSetting(Action<Form> handler)
+        {
+            Ui.Modal(() => Ui.Find<MenuStrip>(_form, "menuStrip1").Items["ToolStripDBSetting"].PerformClick(), handler);
+            return _form;
+        }
+
         long Count(string table)
         {
             return (long)Ui.Sql(_db, "select count(*) from " + table);
@@ -124,6 +131,105 @@ namespace KiriToDotNetConvert.Tests
             Assert.Equal("教材費|11|0102", Ui.Sql(_db, "select 会計名 || '|' || 項1 || '|' || CODE from 会計科目マスタ where 会計名コード = '110102'"));
             Assert.Equal("2019/06/01 00:00:00|0|1200|2|1|令和", Ui.Sql(_db, "select 年月日 || '|' || 収入額 || '|' || 支出額 || '|' || SEQ || '|' || 年 || '|' || 元号 from 会計管理 where 伝番 = 2"));
             Assert.Equal("11,21", Ui.Sql(_db, "select group_concat(項1) from 同一通帳管理"));
+        }
+    
+        [Fact]
+        public void ExecuteWithABadRowFailsThatImportKeepsItsRowsAndWritesTheLog()
+        {
+            Ui.Sql(_db, "insert into 会計管理 (年度, 摘要) values (1, '前回')");
+            Ui.WriteCsv(Path.Combine(_csv, "会計管理.csv"),
+                "年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度",
+                ",2019/05/10,110101,授業料,,,5000,0,収入,授業料,授業料,,1,1989");
+            Config(_db);
+            Start();
+            ChooseCsvFolder();
+            Assert.Equal(new[] { "コンバートに失敗しました。\nログファイルを確認して下さい。" }, Execute(DialogResult.OK));
+            Assert.Equal(new object[] { "成功", "失敗", "成功" }, Grid().AsEnumerable().Select(r => r["結果"]));
+            Assert.Equal("前回", Ui.Sql(_db, "select group_concat(摘要) from 会計管理"));
+            string log = Path.Combine(Ui.Desktop, "納入金コンバートエラーLog" + DateTime.Now.ToString("dd") + ".txt");
+            Assert.Contains("2行目\r\n年度が未入力です。", File.ReadAllText(log, Encoding.GetEncoding("shift_jis")).Replace(Environment.NewLine, "\r\n"));
+        }
+
+        [Fact]
+        public void ExecuteStopsOnAMissingFolderSelectionOrCsv()
+        {
+            Config(_db);
+            Start();
+            Assert.Equal(new[] { "csvファイルパスフォルダが存在しません" }, Execute(DialogResult.OK));
+            ChooseCsvFolder();
+            Ui.Find<CheckBox>(_form, "chkboxSelect").Checked = false;
+            Assert.Equal(new[] { "変換対象が選択されていません。" }, Execute(DialogResult.OK));
+            Ui.Find<CheckBox>(_form, "chkboxSelect").Checked = true;
+            File.Delete(Path.Combine(_csv, "会計管理.csv"));
+            System.Threading.Thread.Sleep(1000); // a backup of the same second would ask to overwrite
+            Assert.Equal(new[] { "下記csvファイルが存在していません。\n会計管理.csv\n" }, Execute(DialogResult.OK));
+            Assert.Equal(0L, Count("会計科目マスタ"));
+        }
+
+        [Fact]
+        public void DatabaseSettingRefusesAnEmptyPathSavesKConfigAndTheMainWindowRechecksIt()
+        {
+            Start();
+            var said = new List<string>();
+            OpenDBSetting(setting =>
+            {
+                Ui.Modal(() => Ui.Click(setting, "保　存"), Ui.Answer(said, DialogResult.OK));
+                Ui.Modal(() => Ui.Click(setting, "参照"), Ui.Pick(_db));
+                Ui.Modal(() => Ui.Click(setting, "保　存"), Ui.Answer(said, DialogResult.OK));
+                Ui.Click(setting, "終　了");
+            });
+            Assert.Equal(new[] { "データベースパスが設定されていません。", "保存しました" }, said);
+            Assert.Equal(_db, new ClsIni(Path.Combine(_app, "K.config")).IniLoad().xmlDBPath);
+            Assert.Equal("School PRO学校会計取込処理  " + _db, _form.Text);
+            Assert.Equal("", Ui.Find<Label>(_form, "LblDB").Text);
+            Assert.True(_form.Enabled);
+            Assert.True(Ui.Find<Button>(_form, "CmdExe").Enabled);
+        }
+
+        [Fact]
+        public void DatabaseSettingLoadsTheSavedPathAndAsksBeforeDroppingAChange()
+        {
+            Config(_db);
+            Start();
+            var said = new List<string>();
+            string shown = null;
+            bool openAfterNo = false;
+            OpenDBSetting(setting =>
+            {
+                var path = Ui.Find<TextBox>(setting, "tbDBPath");
+                shown = path.Text;
+                path.Text = "/elsewhere/Kaikei.mdb";
+                path.Modified = true;
+                Ui.Modal(() => Ui.Click(setting, "終　了"), Ui.Answer(said, DialogResult.No));
+                openAfterNo = !setting.IsDisposed;
+                Ui.Modal(() => Ui.Click(setting, "終　了"), Ui.Answer(said, DialogResult.Yes));
+            });
+            Assert.Equal(_db, shown);
+            Assert.True(openAfterNo);
+            Assert.Equal(2, said.Count(m => m == "設定が保存されていません。終了してもよろしいですか？"));
+            Assert.Equal(_db, new ClsIni(Path.Combine(_app, "K.config")).IniLoad().xmlDBPath);
+        }
+
+        [Fact]
+        public void SettingCheckSaysWhatIsWrong()
+        {
+            Config("");
+            Start();
+            Assert.Equal("データベース設定がされていません。データベース設定を行って下さい。", Ui.Find<Label>(_form, "LblDB").Text);
+            string missing = Path.Combine(_app, "none.mdb");
+            Config(missing);
+            OpenDBSetting(setting => Ui.Click(setting, "終　了"));
+            Assert.Equal("指定されたデータベースが見つかりません。データベース設定を行って下さい。", Ui.Find<Label>(_form, "LblDB").Text);
+            Assert.Equal("School PRO学校会計取込処理  " + missing, _form.Text);
+            Assert.False(Ui.Find<Button>(_form, "CmdExe").Enabled);
+        }
+
+        [Fact]
+        public void EndClosesTheWindow()
+        {
+            Start();
+            Ui.Find<Button>(_form, "CmdEnd").PerformClick();
+            Assert.True(_form.IsDisposed);
         }
     }
 }
