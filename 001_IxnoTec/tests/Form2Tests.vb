@@ -51,6 +51,17 @@ Public Class Form2Tests
     End Sub
 
     <Fact>
+    Public Sub TheStartOpensForm2()
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim app As Object = Activator.CreateInstance(GetType(IxnoTec.Form2).Assembly.GetType("IxnoTec.My.MyApplication"), True)
+        app.GetType().GetMethod("OnCreateMainForm", flags).Invoke(app, Nothing)
+        Dim main As Form = CType(app.GetType().GetProperty("MainForm", flags).GetValue(app), Form)
+        Assert.IsType(Of IxnoTec.Form2)(main)
+        Assert.Equal("会計マスタ", main.Text)
+        main.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub Button1ShowsTheChosenFile()
         Dim fileName As String = CashBook("2019_shusi_suito.csv")
         Choose(fileName)
