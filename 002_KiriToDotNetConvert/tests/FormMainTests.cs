@@ -74,10 +74,9 @@ namespace KiriToDotNetConvert.Tests
             return said;
         }
 
-        Form OpenDBSetting(Action<Form> handler)
+        void OpenDBSetting(Action<Form> handler)
         {
             Ui.Modal(() => Ui.Find<MenuStrip>(_form, "menuStrip1").Items["ToolStripDBSetting"].PerformClick(), handler);
-            return _form;
         }
 
         long Count(string table)
@@ -96,7 +95,7 @@ namespace KiriToDotNetConvert.Tests
             Assert.False(Ui.Find<Button>(_form, "CmdExe").Enabled);
             Assert.Equal("Ver.1.0.0", Ui.Find<StatusStrip>(_form, "statusStrip1").Items["LblVer"].Text);
         }
-    
+
         [Fact]
         public void SelectAllCheckboxSetsEveryRow()
         {
@@ -132,7 +131,7 @@ namespace KiriToDotNetConvert.Tests
             Assert.Equal("2019/06/01 00:00:00|0|1200|2|1|令和", Ui.Sql(_db, "select 年月日 || '|' || 収入額 || '|' || 支出額 || '|' || SEQ || '|' || 年 || '|' || 元号 from 会計管理 where 伝番 = 2"));
             Assert.Equal("11,21", Ui.Sql(_db, "select group_concat(項1) from 同一通帳管理"));
         }
-    
+
         [Fact]
         public void ExecuteWithABadRowFailsThatImportKeepsItsRowsAndWritesTheLog()
         {

@@ -65,24 +65,17 @@ namespace KiriToDotNetConvert.Tests
 
         public static void Click(Control parent, string text)
         {
-            Find(parent, text).PerformClick();
-        }
-
-        static Button Find(Control parent, string text)
-        {
-            return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(c.Controls.Cast<Control>()))
-                .OfType<Button>().First(b => b.Text == text);
-        }
-
-        public static string Said(Form box)
-        {
-            return (string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box);
+            parent.Controls.OfType<Button>().First(b => b.Text == text).PerformClick();
         }
 
         /// <summary>A handler that records a message box's text and answers it.</summary>
         public static Action<Form> Answer(List<string> said, DialogResult answer)
         {
-            return box => { said.Add(Said(box)); box.DialogResult = answer; };
+            return box =>
+            {
+                said.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box));
+                box.DialogResult = answer;
+            };
         }
 
         /// <summary>A handler that types a path into a file dialog and opens it.</summary>
