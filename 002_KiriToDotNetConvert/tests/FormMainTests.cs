@@ -150,6 +150,34 @@ namespace KiriToDotNetConvert.Tests
         }
 
         [Fact]
+        public void CancelInTheProgressDialogStopsThatImportAndTheOnesAfterIt()
+        {
+            Ui.Sql(_db, "insert into 同一通帳管理 (項1) values ('前回')");
+            var lines = new List<string> { "年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度" };
+            for (int i = 1; i <= 20000; i++) lines.Add("1,2019/05/10,110101,授業料,,,5000,0,収入,授業料,授業料,," + i + ",1989");
+            Ui.WriteCsv(Path.Combine(_csv, "会計管理.csv"), lines.ToArray());
+            Config(_db);
+            Start();
+            ChooseCsvFolder();
+            Grid().Rows[0]["選択"] = false;
+            // The progress dialog lives on a thread of its own: its キャンセル is clicked there once it shows.
+            var cancel = new System.Threading.Thread(() =>
+            {
+                Form progress = null;
+                while (progress == null)
+                {
+                    System.Threading.Thread.Sleep(10);
+                    progress = Application.OpenForms.Cast<Form>().ToArray().FirstOrDefault(f => f is FrmProgress && f.IsHandleCreated && f.Visible);
+                }
+                progress.Invoke(new MethodInvoker(() => Ui.Click(progress, "キャンセル")));
+            }) { IsBackground = true };
+            cancel.Start();
+            Assert.Equal(new[] { "処理がキャンセルされました。" }, Execute(DialogResult.OK));
+            Assert.Equal(new object[] { "", "キャンセル", "" }, Grid().AsEnumerable().Select(r => r["結果"]));
+            Assert.Equal("前回", Ui.Sql(_db, "select group_concat(項1) from 同一通帳管理"));
+        }
+
+        [Fact]
         public void ExecuteStopsOnAMissingFolderSelectionOrCsv()
         {
             Config(_db);
@@ -207,6 +235,16 @@ namespace KiriToDotNetConvert.Tests
             Assert.True(openAfterNo);
             Assert.Equal(2, said.Count(m => m == "設定が保存されていません。終了してもよろしいですか？"));
             Assert.Equal(_db, new ClsIni(Path.Combine(_app, "K.config")).IniLoad().xmlDBPath);
+        }
+
+        [Fact]
+        public void DatabaseSettingIsDisposedOnceItsEndHasClosedIt()
+        {
+            Start();
+            Form shown = null;
+            OpenDBSetting(setting => { shown = setting; Ui.Click(setting, "終　了"); });
+            Assert.True(shown.IsDisposed);
+            Assert.True(_form.Enabled);
         }
 
         [Fact]

@@ -228,7 +228,7 @@ namespace KiriToDotNetConvert.Convert
                         _objKekka.StrKekka = "確認";
 
                     }
-                    else
+                    else if (_objKekka.StrKekka != "キャンセル")
                     {
                         _objKekka.StrKekka = "成功";
                     }
