@@ -417,6 +417,8 @@ namespace KiriToDotNetConvert
 		{
 			var formDBSetting = new FormDBSetting();
 			formDBSetting.ShowDialog();
+			// A dialog shown with ShowDialog is only hidden when it closes; it is disposed here.
+			formDBSetting.Dispose();
 			// Settings are re-checked after the dialog closes, whatever the dialog returned.
 			DBSettingChk();
 		}
