@@ -13,7 +13,6 @@ namespace KiriToDotNetConvert.Tests
     /// <summary>The converters as ConvertFactory makes them, on a stand-in database.</summary>
     public class ConverterTests
     {
-        const string MasterHeader = "会計名コード,会計名,項,目,節,収支";
         readonly string _folder = Ui.NewFolder();
         readonly string _db;
 
@@ -37,7 +36,7 @@ namespace KiriToDotNetConvert.Tests
         [Fact]
         public void MasterRefusesBadCodesDuplicatesAndEmptyRows()
         {
-            ClsKekka kekka = Run("会計科目マスタ", "会計マスタ.csv", MasterHeader,
+            ClsKekka kekka = Run("会計科目マスタ", "会計マスタ.csv", Ui.MasterHeader,
                 "1,授業料,授業料,授業料,,収入",
                 "",
                 "110101,授業料,授業料,授業料,,収入",
@@ -54,7 +53,7 @@ namespace KiriToDotNetConvert.Tests
         [Fact]
         public void SameBankBookRefusesOneDigitCodesAndEmptyRows()
         {
-            ClsKekka kekka = Run("同一通帳管理", "会計マスタ.csv", MasterHeader,
+            ClsKekka kekka = Run("同一通帳管理", "会計マスタ.csv", Ui.MasterHeader,
                 "1,授業料,授業料,授業料,,収入",
                 "");
             Assert.Equal("失敗", kekka.StrKekka);
@@ -66,7 +65,7 @@ namespace KiriToDotNetConvert.Tests
         public void LedgerRefusesEmptyYearsBadDatesAmountsAndEmptyRows()
         {
             ClsKekka kekka = Run("会計管理", "会計管理.csv",
-                "年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度",
+                Ui.LedgerHeader,
                 ",2019/13/40,110101,授業料,,x,5千,0,収入,授業料,授業料,,1,1989",
                 "");
             Assert.Equal("失敗", kekka.StrKekka);
@@ -80,7 +79,7 @@ namespace KiriToDotNetConvert.Tests
         [Fact]
         public void AHeaderOnlyCsvImportsNothing()
         {
-            ClsKekka kekka = Run("会計科目マスタ", "会計マスタ.csv", MasterHeader);
+            ClsKekka kekka = Run("会計科目マスタ", "会計マスタ.csv", Ui.MasterHeader);
             Assert.Equal("成功", kekka.StrKekka);
             Assert.Equal("0/0", kekka.Total);
         }

@@ -25,12 +25,12 @@ namespace KiriToDotNetConvert.Tests
             _csv = Directory.CreateDirectory(Path.Combine(work, "csv")).FullName;
             _db = Ui.NewDb(work);
             Ui.WriteCsv(Path.Combine(_csv, "会計マスタ.csv"),
-                "会計名コード,会計名,項,目,節,収支",
+                Ui.MasterHeader,
                 "110101,授業料,授業料,授業料,,収入",
                 "110102,教材費,授業料,教材費,,収入",
                 "210101,消耗品費,教育費,消耗品,,支出");
             Ui.WriteCsv(Path.Combine(_csv, "会計管理.csv"),
-                "年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度",
+                Ui.LedgerHeader,
                 "1,2019/05/10,110101,授業料,,,5000,0,収入,授業料,授業料,,1,1989",
                 "1,2019/06/01,210101,文具,,,0,1200,支出,教育費,消耗品,,2,1989");
         }
@@ -137,7 +137,7 @@ namespace KiriToDotNetConvert.Tests
         {
             Ui.Sql(_db, "insert into 会計管理 (年度, 摘要) values (1, '前回')");
             Ui.WriteCsv(Path.Combine(_csv, "会計管理.csv"),
-                "年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度",
+                Ui.LedgerHeader,
                 ",2019/05/10,110101,授業料,,,5000,0,収入,授業料,授業料,,1,1989");
             Config(_db);
             Start();
@@ -153,7 +153,7 @@ namespace KiriToDotNetConvert.Tests
         public void CancelInTheProgressDialogStopsThatImportAndTheOnesAfterIt()
         {
             Ui.Sql(_db, "insert into 同一通帳管理 (項1) values ('前回')");
-            var lines = new List<string> { "年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度" };
+            var lines = new List<string> { Ui.LedgerHeader };
             for (int i = 1; i <= 20000; i++) lines.Add("1,2019/05/10,110101,授業料,,,5000,0,収入,授業料,授業料,," + i + ",1989");
             Ui.WriteCsv(Path.Combine(_csv, "会計管理.csv"), lines.ToArray());
             Config(_db);

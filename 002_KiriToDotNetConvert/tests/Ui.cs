@@ -20,6 +20,9 @@ namespace KiriToDotNetConvert.Tests
     {
         public static readonly string Root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
         public static readonly string Desktop;
+        /// <summary>The header lines of 会計マスタ.csv and 会計管理.csv.</summary>
+        public const string MasterHeader = "会計名コード,会計名,項,目,節,収支";
+        public const string LedgerHeader = "年度,年月日,会計名コード,摘要,支払先,予算額,収入額,支出額,収支,項,目,節,伝番,西暦年度";
 
         static Ui()
         {
