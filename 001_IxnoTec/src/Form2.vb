@@ -221,8 +221,8 @@ Public Class Form2
 
 
             ' From 2019/05/01 on, a 年度 above 30 has 30 subtracted, so 31 becomes 1; earlier dates
-            ' keep their year.
-            If CDate(Dt1.Rows(I)("年月日").ToString) >= CDate("2019/05/01") Then
+            ' and rows without a date keep their year.
+            If Dt1.Rows(I)("年月日").ToString <> "" AndAlso CDate(Dt1.Rows(I)("年月日").ToString) >= CDate("2019/05/01") Then
                 If CInt(Dt1.Rows(I)("年度").ToString) > 30 Then
                     Dt1.Rows(I)("年度") = CInt(Dt1.Rows(I)("年度").ToString()) - 30
                 End If
