@@ -77,9 +77,8 @@ namespace KiriToDotNetConvert
         public static string SeirekiToWarekiSlash(string target)
         {
             DateTime date;
-            // A failed parse leaves date at DateTime.MinValue, which is then formatted with no
-            // error reported.
-            DateTime.TryParse(target, out date);
+            // A date that does not parse gives an empty string.
+            if (!DateTime.TryParse(target, out date)) return "";
 
             return date.ToString("yy/MM/dd", GetCultureInfo());
         }
@@ -94,7 +93,7 @@ namespace KiriToDotNetConvert
             DateTime date;
             // Same failure behaviour as SeirekiToWarekiSlash, but without zero padding, so
             // 2020/1/2 gives 2/1/2.
-            DateTime.TryParse(target, out date);
+            if (!DateTime.TryParse(target, out date)) return "";
 
             return date.ToString("y/M/d", GetCultureInfo());
         }

@@ -39,6 +39,8 @@ namespace KiriToDotNetConvert
             if (strFilname != "")
             {
                 tbDBPath.Text = strFilname;
+                // Text set from code leaves Modified false; the chosen path is unsaved until 保存.
+                tbDBPath.Modified = true;
             }
 
         }

@@ -51,14 +51,16 @@ namespace KiriToDotNetConvert.Tests
         }
 
         [Fact]
-        public void SameBankBookRefusesOneDigitCodesAndEmptyRows()
+        public void SameBankBookRefusesShortOrEmptyCodesAndEmptyRows()
         {
             ClsKekka kekka = Run("同一通帳管理", "会計マスタ.csv", Ui.MasterHeader,
                 "1,授業料,授業料,授業料,,収入",
-                "");
+                "",
+                ",文具,教育費,消耗品,,支出");
             Assert.Equal("失敗", kekka.StrKekka);
-            Assert.Contains("項1の桁が2桁以下です。", kekka.LogMsg);
-            Assert.Contains("データがありません", kekka.LogMsg);
+            Assert.Contains("2行目" + Environment.NewLine + "項1の桁が2桁以下です。", kekka.LogMsg);
+            Assert.Contains("3行目" + Environment.NewLine + "データがありません", kekka.LogMsg);
+            Assert.Contains("4行目" + Environment.NewLine + "項1の桁が2桁以下です。", kekka.LogMsg);
         }
 
         [Fact]
@@ -100,9 +102,9 @@ namespace KiriToDotNetConvert.Tests
             Ui.Modal(() => replaced = new DBBackup(_db).BackUp(copy), Ui.Answer(said, DialogResult.Yes));
             Assert.True(replaced);
             Assert.Equal(new FileInfo(_db).Length, new FileInfo(copy).Length);
-            Ui.Modal(() => kept = new DBBackup(_db).BackUp(copy), Ui.Answer(said, DialogResult.No), Ui.Answer(said, DialogResult.OK));
+            Ui.Modal(() => kept = new DBBackup(_db).BackUp(copy), Ui.Answer(said, DialogResult.No));
             Assert.False(kept);
-            Assert.StartsWith("DBバックアップ中にエラーが発生しました。", said[2]);
+            Assert.Equal(2, said.Count);
         }
     }
 }

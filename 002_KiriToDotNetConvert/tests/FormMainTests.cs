@@ -136,6 +136,8 @@ namespace KiriToDotNetConvert.Tests
         public void ExecuteWithABadRowFailsThatImportKeepsItsRowsAndWritesTheLog()
         {
             Ui.Sql(_db, "insert into 会計管理 (年度, 摘要) values (1, '前回')");
+            string log = Path.Combine(Ui.Desktop, "納入金コンバートエラーLog" + DateTime.Now.ToString("dd") + ".txt");
+            File.WriteAllText(log, "前の実行\r\n", Encoding.GetEncoding("shift_jis"));
             Ui.WriteCsv(Path.Combine(_csv, "会計管理.csv"),
                 Ui.LedgerHeader,
                 ",2019/05/10,110101,授業料,,,5000,0,収入,授業料,授業料,,1,1989");
@@ -145,7 +147,7 @@ namespace KiriToDotNetConvert.Tests
             Assert.Equal(new[] { "コンバートに失敗しました。\nログファイルを確認して下さい。" }, Execute(DialogResult.OK));
             Assert.Equal(new object[] { "成功", "失敗", "成功" }, Grid().AsEnumerable().Select(r => r["結果"]));
             Assert.Equal("前回", Ui.Sql(_db, "select group_concat(摘要) from 会計管理"));
-            string log = Path.Combine(Ui.Desktop, "納入金コンバートエラーLog" + DateTime.Now.ToString("dd") + ".txt");
+            Assert.StartsWith("前の実行\r\n", File.ReadAllText(log, Encoding.GetEncoding("shift_jis")));
             Assert.Contains("2行目\r\n年度が未入力です。", File.ReadAllText(log, Encoding.GetEncoding("shift_jis")).Replace(Environment.NewLine, "\r\n"));
         }
 
@@ -169,11 +171,14 @@ namespace KiriToDotNetConvert.Tests
                     System.Threading.Thread.Sleep(10);
                     progress = Application.OpenForms.Cast<Form>().ToArray().FirstOrDefault(f => f is FrmProgress && f.IsHandleCreated && f.Visible);
                 }
+                // once the inserts have begun
+                while ((int)progress.Invoke(new Func<int>(() => Ui.Find<ProgressBar>(progress, "ProgressBar").Value)) == 0) System.Threading.Thread.Sleep(10);
                 progress.Invoke(new MethodInvoker(() => Ui.Click(progress, "キャンセル")));
             }) { IsBackground = true };
             cancel.Start();
             Assert.Equal(new[] { "処理がキャンセルされました。" }, Execute(DialogResult.OK));
             Assert.Equal(new object[] { "", "キャンセル", "" }, Grid().AsEnumerable().Select(r => r["結果"]));
+            Assert.Equal(0L, Count("会計管理"));
             Assert.Equal("前回", Ui.Sql(_db, "select group_concat(項1) from 同一通帳管理"));
         }
 
@@ -225,6 +230,8 @@ namespace KiriToDotNetConvert.Tests
             {
                 var path = Ui.Find<TextBox>(setting, "tbDBPath");
                 shown = path.Text;
+                Ui.Modal(() => Ui.Click(setting, "参照"), Ui.Pick(_db));
+                Ui.Modal(() => Ui.Click(setting, "終　了"), Ui.Answer(said, DialogResult.No));
                 path.Text = "/elsewhere/Kaikei.mdb";
                 path.Modified = true;
                 Ui.Modal(() => Ui.Click(setting, "終　了"), Ui.Answer(said, DialogResult.No));
@@ -233,7 +240,7 @@ namespace KiriToDotNetConvert.Tests
             });
             Assert.Equal(_db, shown);
             Assert.True(openAfterNo);
-            Assert.Equal(2, said.Count(m => m == "設定が保存されていません。終了してもよろしいですか？"));
+            Assert.Equal(3, said.Count(m => m == "設定が保存されていません。終了してもよろしいですか？"));
             Assert.Equal(_db, new ClsIni(Path.Combine(_app, "K.config")).IniLoad().xmlDBPath);
         }
 

@@ -91,27 +91,34 @@ namespace KiriToDotNetConvert.Tests
             };
         }
 
+        static int _depth;
+
         /// <summary>
         /// Runs an action that opens modal windows and hands each window that opens, in turn, to
-        /// the next handler. The progress dialog is left to the program.
+        /// the next handler; the innermost call takes them. The progress dialog is left to the
+        /// program; a window that no handler is left for is closed and fails the test.
         /// </summary>
         public static void Modal(Action open, params Action<Form>[] handlers)
         {
             var queue = new Queue<Action<Form>>(handlers);
             var seen = new HashSet<Form>(Application.OpenForms.Cast<Form>());
+            int depth = ++_depth;
+            string unexpected = null;
             using (var timer = new Timer { Interval = 100 })
             {
                 timer.Tick += (s, e) =>
                 {
                     var form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && !seen.Contains(f) && !(f is FrmProgress));
-                    if (form == null || queue.Count == 0) return;
+                    if (form == null || depth != _depth) return;
                     seen.Add(form);
-                    queue.Dequeue()(form);
+                    if (queue.Count > 0) queue.Dequeue()(form);
+                    else { unexpected = form.Text; form.Close(); }
                 };
                 timer.Start();
-                open();
+                try { open(); } finally { _depth--; }
             }
             Assert.Empty(queue);
+            Assert.Null(unexpected);
         }
     }
 }

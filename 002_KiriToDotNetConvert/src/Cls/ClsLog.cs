@@ -28,8 +28,8 @@ namespace KiriToDotNetConvert.Cls
 
             //ﾛｸﾞﾌｧｲﾙのﾌﾙﾊﾟｽ
             logDir = System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory);
-            // The file name carries only the day of the month, so the logs rotate over a month.
-            // For example, a log written on the 5th overwrites the earlier 5th's log.
+            // The file name carries only the day of the month, so the logs rotate over a month;
+            // the messages of one day are added to that day's file.
             _logFile = logDir + @"\納入金コンバートエラーLog" + dt.ToString("dd") + ".txt";
 
             //1ヶ月前のﾛｸﾞ(明日の日付)を削除
@@ -74,9 +74,8 @@ namespace KiriToDotNetConvert.Cls
             sw = null;
             try
             {
-                // Append is false, so each call replaces the day's file. Only the last message of
-                // the day is kept.
-                sw = new StreamWriter(_logFile, false, Encoding.GetEncoding("Shift-JIS"));
+                // Append is true, so each call adds to the day's file and earlier messages stay.
+                sw = new StreamWriter(_logFile, true, Encoding.GetEncoding("Shift-JIS"));
                 sw.WriteLine(logTextForWindow);
             }
             catch (Exception e)

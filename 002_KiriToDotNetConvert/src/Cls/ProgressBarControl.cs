@@ -120,6 +120,7 @@ namespace KiriToDotNetConvert.Cls
 
             //開始するまで待つ
             startEvent.WaitOne();
+            startEvent.Close();
         }
 
         /// <summary>

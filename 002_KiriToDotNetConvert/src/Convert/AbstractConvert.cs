@@ -199,7 +199,7 @@ namespace KiriToDotNetConvert.Convert
                         {
                             strIndex += 1;
 
-                            _objKekka.ThroughCnt += strIndex;
+                            _objKekka.ThroughCnt += 1;
                             _objKekka.LogMsg += System.Environment.NewLine + "読み飛ばし対象データ:" + (loop + 1) + "行目" + System.Environment.NewLine + kenMast + throughMsg + System.Environment.NewLine;
 
 
@@ -221,7 +221,15 @@ namespace KiriToDotNetConvert.Convert
                         }
                     }
 
-                    objADb.Commit();
+                    // A cancelled import keeps none of its rows.
+                    if (_objKekka.StrKekka == "キャンセル")
+                    {
+                        objADb.Rollback();
+                    }
+                    else
+                    {
+                        objADb.Commit();
+                    }
 
                     if (strIndex > 0)
                     {

@@ -44,7 +44,7 @@ namespace KiriToDotNetConvert.Convert
 
         protected override bool ReadDataChk()
         {
-            int index = 1;
+            int index = 0;
             foreach (string[] line in _dataList)
             {
                 if (line.Length == 0)
@@ -54,7 +54,7 @@ namespace KiriToDotNetConvert.Convert
                     index++;
                     continue;
                 }
-                if (line[0].Length > 0 && line[0].Length < 2)
+                if (line[0].Length < 2)
                 {
                     _objKekka.StrKekka = "失敗";
                     _objKekka.LogMsg += System.Environment.NewLine + "エラー対象データ:" + (index + 1) + "行目" + System.Environment.NewLine + "項1の桁が2桁以下です。" + System.Environment.NewLine;
@@ -131,7 +131,7 @@ namespace KiriToDotNetConvert.Convert
                         if (ThroughCondition(line) == true)
                         {
                             strIndex += 1;
-                            _objKekka.ThroughCnt += strIndex;
+                            _objKekka.ThroughCnt += 1;
                             _objKekka.LogMsg += System.Environment.NewLine + "読み飛ばし対象データ:" + (loop + 1) + "行目" + System.Environment.NewLine + kenMast + throughMsg + System.Environment.NewLine;
 
 
@@ -151,7 +151,15 @@ namespace KiriToDotNetConvert.Convert
                         }
                     }
 
-                    objADb.Commit();
+                    // A cancelled import keeps none of its rows.
+                    if (_objKekka.StrKekka == "キャンセル")
+                    {
+                        objADb.Rollback();
+                    }
+                    else
+                    {
+                        objADb.Commit();
+                    }
 
                     if (strIndex > 0)
                     {

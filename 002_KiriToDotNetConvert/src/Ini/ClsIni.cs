@@ -39,11 +39,11 @@ namespace KiriToDotNetConvert.Ini
             {
                 XmlSerializer xml_s = new XmlSerializer(typeof(ClsIniSettings));
 
-                FileStream fs = new FileStream(_fileName, FileMode.Open);
-                XmlReader reader = XmlReader.Create(fs, new XmlReaderSettings { DtdProcessing = DtdProcessing.Prohibit, XmlResolver = null });
-                appSettings = (ClsIniSettings)xml_s.Deserialize(reader);
-                reader.Close();
-                fs.Close();
+                using (FileStream fs = new FileStream(_fileName, FileMode.Open))
+                using (XmlReader reader = XmlReader.Create(fs, new XmlReaderSettings { DtdProcessing = DtdProcessing.Prohibit, XmlResolver = null }))
+                {
+                    appSettings = (ClsIniSettings)xml_s.Deserialize(reader);
+                }
             }
             catch (Exception ex)
             {

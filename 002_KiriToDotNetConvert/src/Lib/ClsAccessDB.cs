@@ -127,7 +127,7 @@ namespace KiriToDotNetConvert.Lib
         /// <summary>
         /// ロールバック
         /// </summary>
-        private void Rollback()
+        public void Rollback()
         {
             this.transaction.Rollback();
         }

@@ -25,6 +25,10 @@ namespace KiriToDotNetConvert.Lib
                     {
                         File.Delete(strFlnm);
                     }
+                    else
+                    {
+                        return returnValue = false;
+                    }
                 }
                 File.Copy(_dbFileName, strFlnm);
             }
@@ -43,18 +47,24 @@ namespace KiriToDotNetConvert.Lib
 
             if (File.Exists(_dbFileName))
             {
-                if (MessageBox.Show("現在のデータは全て消去されます。よろしいですか?", "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) == DialogResult.Yes)
-                {
-                    File.Delete(_dbFileName);
-                }
-                else
+                // The copy below overwrites the current database, so a backup that can't be read
+                // leaves it as it was.
+                if (MessageBox.Show("現在のデータは全て消去されます。よろしいですか?", "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) != DialogResult.Yes)
                 {
                     returnValue = false;
                 }
             }
             if (returnValue)
             {
-                File.Copy(strFlnm, _dbFileName);
+                try
+                {
+                    File.Copy(strFlnm, _dbFileName, true);
+                }
+                catch (Exception ex)
+                {
+                    MessageBox.Show("リストア中にエラーが発生しました。エラー詳細：\n" + ex.Message, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    return returnValue = false;
+                }
                 MessageBox.Show("リストアは終了しました", "確認", MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
             else
