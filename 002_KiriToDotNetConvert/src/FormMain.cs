@@ -42,7 +42,7 @@ namespace KiriToDotNetConvert
 			ClsStaticDB.AppPath = Application.StartupPath;
 		}
 
-		private void Form1_Load(object sender, EventArgs e)
+		private void FormMain_Load(object sender, EventArgs e)
 		{
 			// The default CSV folder is on the desktop. Execution checks it exists before anything
 			// else.
@@ -191,10 +191,10 @@ namespace KiriToDotNetConvert
 			}
 			this.Cursor = Cursors.WaitCursor;
 			// バックアップDB名作成
-			var aaa = Directory.GetParent(ClsStaticDB.AppPath);
+			var appParent = Directory.GetParent(ClsStaticDB.AppPath);
 
 			// バックアップフォルダ作成
-			_backupFolder = Path.Combine(aaa.FullName, "bk", DateTime.Now.ToString("yyyyMMdd"));
+			_backupFolder = Path.Combine(appParent.FullName, "bk", DateTime.Now.ToString("yyyyMMdd"));
 			// Backups are grouped into one folder per day, next to the application folder. The
 			// seconds in the file name keep repeated runs on the same day from overwriting each
 			// other.
@@ -275,15 +275,15 @@ namespace KiriToDotNetConvert
 
 			var fuka = kekkaList.Where(x => x.StrKekka == "失敗").Count();
 			var cancel = kekkaList.Where(x => x.StrKekka == "キャンセル").Count();
-			var kekka2 = kekkaList.Where(x => x.ThroughCnt > 0).Count();
+			var through = kekkaList.Where(x => x.ThroughCnt > 0).Count();
 
 			// Cancel and failure are checked separately, so both messages can appear after one
 			// run. The success messages only show when neither happened.
-			if (fuka == 0 && cancel == 0 && kekka2 == 0)
+			if (fuka == 0 && cancel == 0 && through == 0)
 			{
 				MessageBox.Show("正常に終了しました。", "コンバート処理", MessageBoxButtons.OK, MessageBoxIcon.Information);
 			}
-			else if (fuka == 0 && cancel == 0 && kekka2 > 0)
+			else if (fuka == 0 && cancel == 0 && through > 0)
 			{
 				MessageBox.Show("処理が正常に終了しましたが、\n一部データに不備があり取り込めませんでした。\nログファイルを確認して下さい。", "コンバート処理", MessageBoxButtons.OK, MessageBoxIcon.Information);
 			}
@@ -299,13 +299,13 @@ namespace KiriToDotNetConvert
 			var lstErrLog = kekkaList.Where(x => x.StrKekka == "失敗").Select(x => x.LogMsg).ToList();
 			// Failed results are logged first, then results with skipped rows. A result that both
 			// failed and skipped rows appears twice.
-			var lstErrLogPath = kekkaList.Where(x => x.ThroughCnt > 0).Select(x => x.LogMsg).ToList();
+			var lstThroughLog = kekkaList.Where(x => x.ThroughCnt > 0).Select(x => x.LogMsg).ToList();
 			var errorLog = "";
 			foreach (var msg in lstErrLog)
 			{
 				errorLog += msg + Environment.NewLine;
 			}
-			foreach (var msg in lstErrLogPath)
+			foreach (var msg in lstThroughLog)
 			{
 				errorLog += msg + Environment.NewLine;
 			}
@@ -397,12 +397,7 @@ namespace KiriToDotNetConvert
 
 		private bool FolderExistChk()
 		{
-			var aaa = Directory.Exists(_pathFolder);
-			if (!aaa)
-			{
-				return false;
-			}
-			return true;
+			return Directory.Exists(_pathFolder);
 		}
 		#endregion
 
