@@ -159,9 +159,9 @@ namespace KiriToDotNetConvert.Convert
         {
             bool returnValue = true;
 
-            string kenMast = "";
+            string lineMsg = "";
             string row = "";
-            int strIndex = 0;
+            int throughCnt = 0;
             ClsAccessDB objADb;
 
 
@@ -193,14 +193,14 @@ namespace KiriToDotNetConvert.Convert
                         }
                         //エラーが起きたとき原因を特定するため
 
-                        kenMast = CreateMsg(line);
+                        lineMsg = CreateMsg(line);
 
                         if (ThroughCondition(line) == true)
                         {
-                            strIndex += 1;
+                            throughCnt += 1;
 
                             _objKekka.ThroughCnt += 1;
-                            _objKekka.LogMsg += System.Environment.NewLine + "読み飛ばし対象データ:" + (loop + 1) + "行目" + System.Environment.NewLine + kenMast + throughMsg + System.Environment.NewLine;
+                            _objKekka.LogMsg += System.Environment.NewLine + "読み飛ばし対象データ:" + (loop + 1) + "行目" + System.Environment.NewLine + lineMsg + throughMsg + System.Environment.NewLine;
 
 
 
@@ -231,7 +231,7 @@ namespace KiriToDotNetConvert.Convert
                         objADb.Commit();
                     }
 
-                    if (strIndex > 0)
+                    if (throughCnt > 0)
                     {
                         _objKekka.StrKekka = "確認";
 
@@ -250,7 +250,7 @@ namespace KiriToDotNetConvert.Convert
                         _prg = null;
                     }
                     _objKekka.StrKekka = "失敗";
-                    _objKekka.LogMsg = "エラー対象データ" + kenMast + System.Environment.NewLine + ex.ToString() + System.Environment.NewLine + ex.StackTrace;
+                    _objKekka.LogMsg = "エラー対象データ" + lineMsg + System.Environment.NewLine + ex.ToString() + System.Environment.NewLine + ex.StackTrace;
                     MessageBox.Show(_param.TableNameAlias + "コンバートにエラーが発生しました\n" + ex.Message, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return false;
                 }
@@ -276,24 +276,24 @@ namespace KiriToDotNetConvert.Convert
         protected virtual string CreateMsg(string[] obj)
         {
             //何行目のデータに問題があるのか知るためのメッセージ
-            StringBuilder KenMast = new StringBuilder();
+            StringBuilder msg = new StringBuilder();
 
             CreateColumn();
 
             for (int index = 0; index < columns.Length; index++)
             {
-                KenMast.Append(columns[index] + "\t");
+                msg.Append(columns[index] + "\t");
             }
-            KenMast.Append(System.Environment.NewLine);
+            msg.Append(System.Environment.NewLine);
 
 
             foreach (string str in obj)
             {
-                KenMast.Append(str + "\t");
+                msg.Append(str + "\t");
             }
-            KenMast.Append(System.Environment.NewLine);
+            msg.Append(System.Environment.NewLine);
 
-            return KenMast.ToString();
+            return msg.ToString();
         }
 
         protected abstract void CreateColumn();

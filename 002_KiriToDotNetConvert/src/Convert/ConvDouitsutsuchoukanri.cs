@@ -77,9 +77,9 @@ namespace KiriToDotNetConvert.Convert
         {
             bool returnValue = true;
 
-            string kenMast = "";
+            string lineMsg = "";
             string row = "";
-            int strIndex = 0;
+            int throughCnt = 0;
             ClsAccessDB objADb;
 
             using (OleDbConnection _con = new OleDbConnection())
@@ -126,13 +126,13 @@ namespace KiriToDotNetConvert.Convert
                         }
 
                         //エラーが起きたとき原因を特定するため
-                        kenMast = CreateMsg(line);
+                        lineMsg = CreateMsg(line);
 
                         if (ThroughCondition(line) == true)
                         {
-                            strIndex += 1;
+                            throughCnt += 1;
                             _objKekka.ThroughCnt += 1;
-                            _objKekka.LogMsg += System.Environment.NewLine + "読み飛ばし対象データ:" + (loop + 1) + "行目" + System.Environment.NewLine + kenMast + throughMsg + System.Environment.NewLine;
+                            _objKekka.LogMsg += System.Environment.NewLine + "読み飛ばし対象データ:" + (loop + 1) + "行目" + System.Environment.NewLine + lineMsg + throughMsg + System.Environment.NewLine;
 
 
                             loop += 1;
@@ -161,7 +161,7 @@ namespace KiriToDotNetConvert.Convert
                         objADb.Commit();
                     }
 
-                    if (strIndex > 0)
+                    if (throughCnt > 0)
                     {
                         _objKekka.StrKekka = "確認";
                     }
@@ -179,7 +179,7 @@ namespace KiriToDotNetConvert.Convert
                         _prg = null;
                     }
                     _objKekka.StrKekka = "失敗";
-                    _objKekka.LogMsg = "エラー対象データ" + kenMast + System.Environment.NewLine + ex.ToString() + System.Environment.NewLine + ex.StackTrace;
+                    _objKekka.LogMsg = "エラー対象データ" + lineMsg + System.Environment.NewLine + ex.ToString() + System.Environment.NewLine + ex.StackTrace;
                     MessageBox.Show(_param.TableNameAlias + "コンバートにエラーが発生しました\n" + ex.Message, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return false;
                 }

@@ -48,20 +48,20 @@ namespace KiriToDotNetConvert.Convert
             SQL.AppendLine("," + ClsCommon.SqlEescape(line[5]));
             SQL.AppendLine("," + ClsCommon.SqlEescape(""));
             SQL.AppendLine("," + ClsCommon.SqlEescape(""));
-            string kaizenkaiKomoku = string.Empty;
-            string kaizenkaikameNo = string.Empty;
+            string kcd = string.Empty;
+            string code = string.Empty;
 
             if (line[0].Length >= 2)
             {
-                kaizenkaiKomoku = line[0].Substring(0, 2);
-                kaizenkaikameNo = line[0].Substring(2);
+                kcd = line[0].Substring(0, 2);
+                code = line[0].Substring(2);
             }
 
-            SQL.AppendLine("," + ClsCommon.SqlEescape(kaizenkaiKomoku));//項1
+            SQL.AppendLine("," + ClsCommon.SqlEescape(kcd));//項1
             int seireki = ClsCommon.GetTodaySeirekiNendo(true);
             SQL.AppendLine("," + seireki);//年度
-            SQL.AppendLine("," + ClsCommon.SqlEescape(kaizenkaiKomoku));//kcd
-            SQL.AppendLine("," + ClsCommon.SqlEescape(kaizenkaikameNo));//code
+            SQL.AppendLine("," + ClsCommon.SqlEescape(kcd));//kcd
+            SQL.AppendLine("," + ClsCommon.SqlEescape(code));//code
             SQL.AppendLine(")");
             return SQL.ToString();
         }
