@@ -220,7 +220,7 @@ namespace KiriToDotNetConvert
         /// 元号名称リストを作成する
         /// </summary>
         /// <remarks></remarks>
-        public static void CreateGagoList()
+        public static void CreateGengoList()
         {
 
             //元号リスト初期化
@@ -289,15 +289,15 @@ namespace KiriToDotNetConvert
             int ERA = Wareki.GetEra(CDate);
 
             DateTimeFormatInfo FormatInfo = GetCultureInfo().DateTimeFormat;
-            const string StrAlphabat = "ABCDEFGHIJKLMNOPQRSTUVWXYZ";
+            const string StrAlphabet = "ABCDEFGHIJKLMNOPQRSTUVWXYZ";
             string GengoShortName = "";
             // Finds the first Latin letter that the culture accepts as an abbreviation for the
             // era. An empty string is returned when no letter matches.
-            for (int i = 0; i < StrAlphabat.Length; i++)
+            for (int i = 0; i < StrAlphabet.Length; i++)
             {
-                if (FormatInfo.GetEra(StrAlphabat[i].ToString()) == ERA)
+                if (FormatInfo.GetEra(StrAlphabet[i].ToString()) == ERA)
                 {
-                    GengoShortName = StrAlphabat[i].ToString();
+                    GengoShortName = StrAlphabet[i].ToString();
                     break;
                 }
             }
@@ -359,13 +359,13 @@ namespace KiriToDotNetConvert
             // matches, and the result is empty.
             ERA = ERA - 1;
             DateTimeFormatInfo FormatInfo = GetCultureInfo().DateTimeFormat;
-            const string StrAlphabat = "ABCDEFGHIJKLMNOPQRSTUVWXYZ";
+            const string StrAlphabet = "ABCDEFGHIJKLMNOPQRSTUVWXYZ";
             string GengoShortName = "";
-            for (int i = 0; i < StrAlphabat.Length; i++)
+            for (int i = 0; i < StrAlphabet.Length; i++)
             {
-                if (FormatInfo.GetEra(StrAlphabat[i].ToString()) == ERA)
+                if (FormatInfo.GetEra(StrAlphabet[i].ToString()) == ERA)
                 {
-                    GengoShortName = StrAlphabat[i].ToString();
+                    GengoShortName = StrAlphabet[i].ToString();
                     break;
                 }
 
@@ -615,7 +615,7 @@ namespace KiriToDotNetConvert
         /// </summary>
         /// <param name="val">文字列</param>
         /// <returns>文字列の前後を'で括って返却</returns>
-        public static String SqlEescape(String val)
+        public static String SqlEscape(String val)
         {
             // Throws when val is null, unlike NullOrString, which returns "null" for an empty
             // string.

@@ -35,10 +35,10 @@ namespace KiriToDotNetConvert
 
         private void CmdRefDB_Click(object sender, EventArgs e)
         {
-            string strFilname = OpenFileDialog();
-            if (strFilname != "")
+            string strFilename = OpenFileDialog();
+            if (strFilename != "")
             {
-                tbDBPath.Text = strFilname;
+                tbDBPath.Text = strFilename;
                 // Text set from code leaves Modified false; the chosen path is unsaved until 保存.
                 tbDBPath.Modified = true;
             }
@@ -108,7 +108,7 @@ namespace KiriToDotNetConvert
 
         }
 
-        private string NetworkPathCovert(string strVal)
+        private string NetworkPathConvert(string strVal)
         {
             if (Regex.IsMatch(strVal, @"^\\+"))
             {

@@ -38,10 +38,10 @@ namespace KiriToDotNetConvert.Cls
                 // The log for tomorrow's day number is a month old, so it is deleted now. On the
                 // 31st that name is 01. A day number not in the next month, such as 30 or 31, is
                 // never cleared this way.
-                string yesterdayLogFile = logDir + @"\納入金コンバートエラーLog" + dt.AddDays(1).ToString("dd") + ".txt";
-                if (File.Exists(yesterdayLogFile))
+                string lastMonthLogFile = logDir + @"\納入金コンバートエラーLog" + dt.AddDays(1).ToString("dd") + ".txt";
+                if (File.Exists(lastMonthLogFile))
                 {
-                    FileInfo fo = new FileInfo(yesterdayLogFile);
+                    FileInfo fo = new FileInfo(lastMonthLogFile);
                     if ((fo.Attributes & FileAttributes.ReadOnly) == FileAttributes.ReadOnly)
                     {
                         // FileInfo.Delete fails on a read-only file, so the attribute is cleared

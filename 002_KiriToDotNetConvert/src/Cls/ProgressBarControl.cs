@@ -47,7 +47,7 @@ namespace KiriToDotNetConvert.Cls
                 //すぐに反映させる
                 _maximum = value;
                 if (m_statusForm != null)
-                    m_statusForm.Invoke(new MethodInvoker(SetProgressMaximun));
+                    m_statusForm.Invoke(new MethodInvoker(SetProgressMaximum));
             }
         }
 
@@ -255,7 +255,7 @@ namespace KiriToDotNetConvert.Cls
         /// <summary>
         /// 最大値のｾｯﾄ
         /// </summary>
-        private void SetProgressMaximun()
+        private void SetProgressMaximum()
         {
             if (m_statusForm != null && !m_statusForm.IsDisposed)
                 m_statusForm.ProgressBar.Maximum = _maximum;

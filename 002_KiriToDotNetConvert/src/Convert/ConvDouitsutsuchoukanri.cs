@@ -33,9 +33,9 @@ namespace KiriToDotNetConvert.Convert
             SQL.AppendLine(" ,年度 ");
             SQL.AppendLine("    )Values( ");
 
-            SQL.AppendLine(ClsCommon.SqlEescape(line[0]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[1]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[2]));
+            SQL.AppendLine(ClsCommon.SqlEscape(line[0]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[1]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[2]));
             SQL.AppendLine("," + line[3]);
 
             SQL.AppendLine(")");

@@ -60,38 +60,38 @@ namespace KiriToDotNetConvert.Convert
             // The date is written between # marks in invariant culture, so the slash separators
             // stay fixed whatever the machine's locale is.
             sb.AppendLine(",#" + tempDate.ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture) +"#");//年月日
-            sb.AppendLine("," + ClsCommon.SqlEescape(line[2]));
-            sb.AppendLine("," + ClsCommon.SqlEescape(line[3]));
-            sb.AppendLine("," + ClsCommon.SqlEescape(line[4]));
+            sb.AppendLine("," + ClsCommon.SqlEscape(line[2]));
+            sb.AppendLine("," + ClsCommon.SqlEscape(line[3]));
+            sb.AppendLine("," + ClsCommon.SqlEscape(line[4]));
             sb.AppendLine("," + ClsCommon.StrToInt(line[5]));
             sb.AppendLine("," + ClsCommon.StrToInt(line[6]));
             sb.AppendLine("," + ClsCommon.StrToInt(line[7]));
             // SEQ is the row position passed in by the caller, not a CSV value.
             sb.AppendLine("," + index);//SEQ
-            sb.AppendLine("," + ClsCommon.SqlEescape(line[8]));
-            sb.AppendLine("," + ClsCommon.SqlEescape(line[9]));
-            sb.AppendLine("," + ClsCommon.SqlEescape(line[10]));
-            sb.AppendLine("," + ClsCommon.SqlEescape(line[11]));
+            sb.AppendLine("," + ClsCommon.SqlEscape(line[8]));
+            sb.AppendLine("," + ClsCommon.SqlEscape(line[9]));
+            sb.AppendLine("," + ClsCommon.SqlEscape(line[10]));
+            sb.AppendLine("," + ClsCommon.SqlEscape(line[11]));
             // Only the first part of the converted date is used, as the year. Month and day come
             // from tempDate, so they appear without a leading zero, for example 3 rather than 03.
-            string[] tempDateArrary = ClsCommon.SeirekiToWarekiSlash2(line[1]).Split('/');
+            string[] tempDateArray = ClsCommon.SeirekiToWarekiSlash2(line[1]).Split('/');
             // String.Split always returns at least one element, so this test is always true and
             // the empty branch below never runs.
-            if (tempDateArrary.Length != 0 )
+            if (tempDateArray.Length != 0 )
             {
-                sb.AppendLine("," + ClsCommon.SqlEescape(tempDateArrary[0]));//年
-                sb.AppendLine("," + ClsCommon.SqlEescape(tempDate.Month.ToString()));
-                sb.AppendLine("," + ClsCommon.SqlEescape(tempDate.Day.ToString()));
+                sb.AppendLine("," + ClsCommon.SqlEscape(tempDateArray[0]));//年
+                sb.AppendLine("," + ClsCommon.SqlEscape(tempDate.Month.ToString()));
+                sb.AppendLine("," + ClsCommon.SqlEscape(tempDate.Day.ToString()));
             }
             else
             {
-                sb.AppendLine("," + ClsCommon.SqlEescape(""));
-                sb.AppendLine("," + ClsCommon.SqlEescape(""));
-                sb.AppendLine("," + ClsCommon.SqlEescape(""));
+                sb.AppendLine("," + ClsCommon.SqlEscape(""));
+                sb.AppendLine("," + ClsCommon.SqlEscape(""));
+                sb.AppendLine("," + ClsCommon.SqlEscape(""));
             }
             
             string Gengo = ClsCommon.GetGengo(tempDate);
-            sb.AppendLine("," + ClsCommon.SqlEescape(Gengo));
+            sb.AppendLine("," + ClsCommon.SqlEscape(Gengo));
             // CSV column 12 goes to 伝番 and column 13 to 西暦年度, because SEQ took one table slot.
             sb.AppendLine("," + ClsCommon.StrToInt(line[12]));//伝票
             sb.AppendLine("," + ClsCommon.StrToInt(line[13]));//西暦年度

@@ -40,14 +40,14 @@ namespace KiriToDotNetConvert.Convert
             SQL.AppendLine("    )Values( ");
 
             SQL.AppendLine("0");
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[0]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[1]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[2]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[3]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[4]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(line[5]));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(""));
-            SQL.AppendLine("," + ClsCommon.SqlEescape(""));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[0]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[1]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[2]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[3]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[4]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(line[5]));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(""));
+            SQL.AppendLine("," + ClsCommon.SqlEscape(""));
             string kcd = string.Empty;
             string code = string.Empty;
 
@@ -57,11 +57,11 @@ namespace KiriToDotNetConvert.Convert
                 code = line[0].Substring(2);
             }
 
-            SQL.AppendLine("," + ClsCommon.SqlEescape(kcd));//項1
+            SQL.AppendLine("," + ClsCommon.SqlEscape(kcd));//項1
             int seireki = ClsCommon.GetTodaySeirekiNendo(true);
             SQL.AppendLine("," + seireki);//年度
-            SQL.AppendLine("," + ClsCommon.SqlEescape(kcd));//kcd
-            SQL.AppendLine("," + ClsCommon.SqlEescape(code));//code
+            SQL.AppendLine("," + ClsCommon.SqlEscape(kcd));//kcd
+            SQL.AppendLine("," + ClsCommon.SqlEscape(code));//code
             SQL.AppendLine(")");
             return SQL.ToString();
         }
