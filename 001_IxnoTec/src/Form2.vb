@@ -34,7 +34,7 @@ Public Class Form2
         End If
     End Sub
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Form2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
     End Sub
 
@@ -235,9 +235,6 @@ Public Class Form2
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
 
 
-        '現在の作業ディレクトリを取得。
-        Dim currentDirPath As String = System.IO.Directory.GetCurrentDirectory()
-
         Dim StrWrite As String
 
         Dim i As Long = 0
@@ -255,7 +252,6 @@ Public Class Form2
             ' The header has 14 columns and each line writes 14 fields.
             For idx As Integer = 0 To DvCsv.Count - 1
 
-                StrWrite = ""
                 StrWrite = DvCsv(idx)("年度").ToString() & ","
                 StrWrite &= DvCsv(idx)("年月日").ToString() & ","
                 StrWrite &= DvCsv(idx)("会計名コード").ToString() & ","
