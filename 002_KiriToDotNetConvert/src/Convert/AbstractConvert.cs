@@ -161,7 +161,6 @@ namespace KiriToDotNetConvert.Convert
 
             string lineMsg = "";
             string row = "";
-            int throughCnt = 0;
             ClsAccessDB objADb;
 
 
@@ -197,8 +196,6 @@ namespace KiriToDotNetConvert.Convert
 
                         if (ThroughCondition(line) == true)
                         {
-                            throughCnt += 1;
-
                             _objKekka.ThroughCnt += 1;
                             _objKekka.LogMsg += System.Environment.NewLine + "読み飛ばし対象データ:" + (loop + 1) + "行目" + System.Environment.NewLine + lineMsg + throughMsg + System.Environment.NewLine;
 
@@ -231,7 +228,7 @@ namespace KiriToDotNetConvert.Convert
                         objADb.Commit();
                     }
 
-                    if (throughCnt > 0)
+                    if (_objKekka.ThroughCnt > 0)
                     {
                         _objKekka.StrKekka = "確認";
 
